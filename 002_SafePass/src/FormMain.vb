@@ -279,7 +279,21 @@ Public Class FormMain
 #End Region
 
 #Region "Property Overrides"
+    Private blnEnabledChanging As Boolean = False
+
+    Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
+        ' Mono repaints a control whose Enabled changes (as a modal dialog opens and closes) by
+        ' calling Refresh, which must not reload the grid then.
+        blnEnabledChanging = True
+        MyBase.OnEnabledChanged(e)
+        blnEnabledChanging = False
+    End Sub
+
     Public Overrides Sub Refresh()
+        If blnEnabledChanging Then
+            MyBase.Refresh()
+            Exit Sub
+        End If
 
         dgPassword.UnselectAll()
         dgPassword_Refresh()

@@ -1,0 +1,163 @@
+Imports Microsoft.Win32
+Imports System.Collections.Concurrent
+Imports System.Runtime.ExceptionServices
+Imports System.Threading
+Imports Reflector.UserInterface
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs each test on one STA thread that all tests share, and answers the modal dialogs that the
+''' test's clicks open, as a user would.
+''' </summary>
+Friend Module UI
+    Private ReadOnly work As New BlockingCollection(Of Action)
+    Private uiThread As Thread
+    Private ReadOnly timers As New List(Of System.Windows.Forms.Timer)
+    Private ReadOnly answered As New HashSet(Of Form)
+
+    Sub Run(body As Action)
+        SyncLock work
+            If uiThread Is Nothing Then
+                uiThread = New Thread(Sub()
+                                          For Each a As Action In work.GetConsumingEnumerable()
+                                              a()
+                                          Next
+                                      End Sub)
+                uiThread.SetApartmentState(ApartmentState.STA)
+                uiThread.IsBackground = True
+                uiThread.Start()
+            End If
+        End SyncLock
+        Dim err As Exception = Nothing
+        Dim done As New ManualResetEventSlim
+        work.Add(Sub()
+                     Try
+                         Registry.CurrentUser.DeleteSubKeyTree("Software\Elrara\SafePass", False)
+                         body()
+                     Catch ex As Exception
+                         err = ex
+                     Finally
+                         CleanUp()
+                         done.Set()
+                     End Try
+                 End Sub)
+        If Not done.Wait(120000) Then Throw New TimeoutException("The test did not end.")
+        If err IsNot Nothing Then ExceptionDispatchInfo.Capture(err).Throw()
+    End Sub
+
+    Private Sub CleanUp()
+        For Each t In timers
+            t.Dispose()
+        Next
+        timers.Clear()
+        answered.Clear()
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            If TypeOf f Is FormMain Then CType(f, FormMain).dsSafePass.AcceptChanges()
+            f.Close()
+            f.Dispose()
+        Next
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Pumps messages until the condition holds; fails after the time-out.</summary>
+    Sub WaitFor(cond As Func(Of Boolean), Optional ms As Integer = 10000)
+        Dim sw = Stopwatch.StartNew()
+        Do Until cond()
+            If sw.ElapsedMilliseconds > ms Then Throw New TimeoutException("Waited in vain.")
+            Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Waits in the background for the next shown form that fits and has not been answered, then
+    ''' runs act with it. The result tells whether it was answered.
+    ''' </summary>
+    Function Answer(Of T As Form)(act As Action(Of T), Optional fits As Func(Of T, Boolean) = Nothing) As Func(Of Boolean)
+        Dim done As Boolean = False
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tm.Tick, Sub()
+                                For Each f In Application.OpenForms.OfType(Of T).ToArray()
+                                    If f.Visible AndAlso Not answered.Contains(f) AndAlso (fits Is Nothing OrElse fits(f)) Then
+                                        tm.Stop()
+                                        answered.Add(f)
+                                        done = True
+                                        act(f)
+                                        Return
+                                    End If
+                                Next
+                            End Sub
+        timers.Add(tm)
+        tm.Start()
+        Return Function() done
+    End Function
+
+    ''' <summary>Answers the next message box by its button; its text goes to the result's list.</summary>
+    Function AnswerMessage(button As String, Optional texts As List(Of String) = Nothing) As Func(Of Boolean)
+        Return Answer(Of Form)(Sub(f)
+                                   If texts IsNot Nothing Then texts.Add(MessageText(f))
+                                   Click(f, button)
+                               End Sub, Function(f) f.GetType().Name = "MessageBoxForm")
+    End Function
+
+    Function MessageText(f As Form) As String
+        Return CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+    End Function
+
+    ''' <summary>Clicks the button with this text anywhere on the form.</summary>
+    Sub Click(f As Control, text As String)
+        For Each c As Control In f.Controls
+            If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then
+                CType(c, Button).PerformClick()
+                Return
+            End If
+            If c.HasChildren Then
+                Click(c, text)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Starts SafePass's main window as Sub Main does and waits until it has been shown.</summary>
+    Function StartMain() As FormMain
+        ' The test host's own first argument is taken for a file name to open: its password is refused.
+        Dim startup = Answer(Of FormPassword)(Sub(f) f.btCancel.PerformClick())
+        Dim m As New FormMain
+        m.Show()
+        WaitFor(startup)
+        Application.DoEvents()
+        Return m
+    End Function
+
+    Function Manager(m As FormMain) As CommandBarManager
+        Return m.Controls.OfType(Of CommandBarManager).Single()
+    End Function
+
+    ''' <summary>The button with this text in the menu bar's menus, found by its path.</summary>
+    Function MenuButton(m As FormMain, ParamArray path As String()) As CommandBarButton
+        Dim items As CommandBarItemCollection = Manager(m).CommandBars(0).Items
+        For i = 0 To path.Length - 1
+            Dim name = path(i)
+            Dim found As CommandBarItem = items.Cast(Of CommandBarItem).First(Function(it) it.Text.Replace("&", "").TrimEnd("."c) = name)
+            If i = path.Length - 1 Then Return CType(found, CommandBarButton)
+            items = CType(found, CommandBarMenu).Items
+        Next
+        Return Nothing
+    End Function
+
+    Function Rows(m As FormMain) As DataView
+        Return CType(m.dgPassword.DataSource, DataView)
+    End Function
+
+    ''' <summary>Adds an entry through the Add button and its dialog.</summary>
+    Sub AddEntry(m As FormMain, title As String, user As String, password As String, Optional url As String = "")
+        Answer(Of FormAddEdit)(Sub(f)
+                                   f.tbTitle.Text = title
+                                   f.tbUserName.Text = user
+                                   f.tbPassword.Text = password
+                                   f.tbUrl.Text = url
+                                   f.btOK.PerformClick()
+                               End Sub)
+        m.btAdd.PerformClick()
+    End Sub
+End Module
