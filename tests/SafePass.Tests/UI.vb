@@ -15,6 +15,7 @@ Friend Module UI
     Private uiThread As Thread
     Private ReadOnly timers As New List(Of System.Windows.Forms.Timer)
     Private ReadOnly answered As New HashSet(Of Form)
+    Private failure As Exception
 
     Sub Run(body As Action)
         SyncLock work
@@ -35,6 +36,7 @@ Friend Module UI
                      Try
                          Registry.CurrentUser.DeleteSubKeyTree("Software\Elrara\SafePass", False)
                          body()
+                         If failure IsNot Nothing Then Throw failure
                      Catch ex As Exception
                          err = ex
                      Finally
@@ -52,6 +54,7 @@ Friend Module UI
         Next
         timers.Clear()
         answered.Clear()
+        failure = Nothing
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
             If TypeOf f Is FormMain Then CType(f, FormMain).dsSafePass.AcceptChanges()
             f.Close()
@@ -83,7 +86,13 @@ Friend Module UI
                                         tm.Stop()
                                         answered.Add(f)
                                         done = True
-                                        act(f)
+                                        Try
+                                            act(f)
+                                        Catch ex As Exception
+                                            ' Fails the test once the dialog is closed.
+                                            failure = ex
+                                            f.Close()
+                                        End Try
                                         Return
                                     End If
                                 Next
