@@ -1064,11 +1064,13 @@ Public Class FormMain
         Dim f As New FormOptions(rflFiles)
         f.Owner = Me
         If f.ShowDialog(Me) = DialogResult.OK Then
-            If RegistryData.GetValue("Hide password") Then
+            If RegistryData.GetValue("Hide Password") Then
                 dgPassword.TableStyles(0).GridColumnStyles(2).MappingName = "PasswordX"
             Else
                 dgPassword.TableStyles(0).GridColumnStyles(2).MappingName = "Password"
             End If
+            ' Mono keeps reading the previous column until the descriptor is cleared.
+            dgPassword.TableStyles(0).GridColumnStyles(2).PropertyDescriptor = Nothing
             Me.cbmRecentFiles_Refresh()
         End If
         f = Nothing
