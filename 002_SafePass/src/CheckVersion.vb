@@ -49,7 +49,7 @@ Public Class CheckVersion
             Dim sReceivem As Stream
             Dim sreReadStream As StreamReader
 
-            hwrqWebRequest = HttpWebRequest.Create(VERSIONURL)
+            hwrqWebRequest = HttpWebRequest.Create(CStr(RegistryData.GetValue("Version URL", VERSIONURL)))
             ' Create web request
 
             hwrqWebRequest.Timeout = TIMEOUT
