@@ -629,7 +629,9 @@ Public Class FormMain
 
             arrKey = uencoding.GetBytes(strKey)
 
-            InStr = New FileStream(strFile, FileMode.Open, FileAccess.Read)
+            ' Unbuffered: under Mono the CryptoStream reads the file at its handle's position, past
+            ' what a buffer has taken in.
+            InStr = New FileStream(strFile, FileMode.Open, FileAccess.Read, FileShare.Read, 1)
 
             msData = New MemoryStream
             r = New RijndaelManaged
@@ -999,9 +1001,11 @@ Public Class FormMain
         strFilename = ""
         sbp1.Text = ""
         dgPassword.CaptionText = ""
+        dgPassword.blnEditMode = True
         dsSafePass.Tables("password").Rows.Clear()
         dsSafePass.Tables("properties").Rows.Clear()
         dsSafePass.AcceptChanges()
+        dgPassword.blnEditMode = False
     End Sub
 
     Private Sub cbbRecentFileList_Click(ByVal sender As Object, ByVal e As EventArgs)

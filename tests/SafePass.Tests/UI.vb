@@ -154,6 +154,42 @@ Friend Module UI
         Return Nothing
     End Function
 
+    ''' <summary>Answers the next open or save file dialog with this path.</summary>
+    Function AnswerFile(path As String) As Func(Of Boolean)
+        Return Answer(Of Form)(Sub(f)
+                                   Dim boxes As New List(Of ComboBox)
+                                   FindBoxes(f, boxes)
+                                   boxes.OrderBy(Function(b) b.Top).First().Text = path
+                                   Click(f, If(f.Text = "Save As", "Save", "Open"))
+                               End Sub, Function(f) f.GetType().Name = "DialogForm")
+    End Function
+
+    Private Sub FindBoxes(c As Control, boxes As List(Of ComboBox))
+        For Each child As Control In c.Controls
+            If child.GetType() Is GetType(ComboBox) Then boxes.Add(CType(child, ComboBox))
+            FindBoxes(child, boxes)
+        Next
+    End Sub
+
+    ''' <summary>Answers the next password dialog with this password.</summary>
+    Function AnswerPassword(password As String) As Func(Of Boolean)
+        Return Answer(Of FormPassword)(Sub(f)
+                                           f.tbPassword.Text = password
+                                           f.btOK.PerformClick()
+                                       End Sub)
+    End Function
+
+    ''' <summary>Saves the entries to a new file through File > Save As.</summary>
+    Sub SaveAs(m As FormMain, path As String, password As String)
+        AnswerFile(path)
+        AnswerPassword(password)
+        MenuButton(m, "File", "Save As").PerformClick()
+    End Sub
+
+    Function NewFile() As String
+        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sap")
+    End Function
+
     Function Rows(m As FormMain) As DataView
         Return CType(m.dgPassword.DataSource, DataView)
     End Function
