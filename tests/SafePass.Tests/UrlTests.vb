@@ -1,0 +1,38 @@
+Public Class UrlTests
+    <Fact>
+    Sub OpenUrlRunsRemoteDesktopAndTheBrowserStandIns()
+        UI.Run(Sub()
+                   Dim log = Path.GetTempFileName()
+                   Dim repo = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
+                   Environment.SetEnvironmentVariable("SAFEPASS_STUB_LOG", log)
+                   Environment.SetEnvironmentVariable("PATH", Path.Combine(repo, "stubs", "bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
+                   RegistryData.SetValue("Use Default Browser", 0)
+                   Dim m = StartMain()
+                   AddEntry(m, "Server", "alice", "p""w \d", "rdp://server1:3389")
+                   m.dgPassword.ContextMenu.MenuItems(4).PerformClick()
+                   AddEntry(m, "Web", "bob", "pw", "http://www.example.org/a b")
+                   m.dgPassword.ContextMenu.MenuItems(4).PerformClick()
+                   WaitFor(Function() File.ReadAllLines(log).Length = 3)
+                   Dim lines = File.ReadAllLines(log)
+                   Assert.Contains("cmdkey.exe [/generic:server1] [/user:alice] [/pass:p""w \d]", lines)
+                   Assert.Contains("mstsc.exe [/v] [server1]", lines)
+                   Assert.Contains("iexplore.exe [http://www.example.org/a b]", lines)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Sub OpenUrlOfASapFileOpensItWithTheEntrysPassword()
+        UI.Run(Sub()
+                   Dim inner = NewFile()
+                   Dim m = StartMain()
+                   AddEntry(m, "Inner", "bob", "pw")
+                   SaveAs(m, inner, "inner-pw")
+                   MenuButton(m, "File", "New").PerformClick()
+                   AddEntry(m, "Link", "", "inner-pw", inner)
+                   AnswerMessage("No")
+                   m.dgPassword.ContextMenu.MenuItems(4).PerformClick()
+                   Assert.Equal({"Inner"}, Rows(m).Cast(Of DataRowView).Select(Function(r) CStr(r("Title"))))
+                   Assert.Equal(inner, m.dgPassword.CaptionText)
+               End Sub)
+    End Sub
+End Class
