@@ -341,8 +341,9 @@ public class DataGridCustom : DataGrid
 			}
 			((DataView)DataSource).Sort = sort;
     }
-    else
+    else if (e.Button == MouseButtons.Left)
     {
+      // Mono's grid would reset the selection on a click of another button, which Windows' grid ignores
       base.OnMouseDown(e);
     }
 		blnMouseClickEvent = false;
@@ -490,7 +491,9 @@ public class DataGridCustom : DataGrid
 	{
 		if (DataSource != null)
 		{
-			GridVScrolled(this, new ScrollEventArgs(ScrollEventType.LargeIncrement, iRow));
+			// Mono scrolls as far as it is told: the first visible row stays within the scroll bar's range.
+			int iLastFirstRow = VertScrollBar.Visible ? VertScrollBar.Maximum - VertScrollBar.LargeChange + 1 : 0;
+			GridVScrolled(this, new ScrollEventArgs(ScrollEventType.LargeIncrement, Math.Max(0, Math.Min(iRow, iLastFirstRow))));
 		}
 	}
 
