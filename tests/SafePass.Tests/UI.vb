@@ -44,7 +44,7 @@ Friend Module UI
                          done.Set()
                      End Try
                  End Sub)
-        If Not done.Wait(120000) Then Throw New TimeoutException("The test did not end.")
+        If Not done.Wait(60000) Then Throw New TimeoutException("The test did not end.")
         If err IsNot Nothing Then ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
@@ -85,6 +85,8 @@ Friend Module UI
                                     If f.Visible AndAlso Not answered.Contains(f) AndAlso (fits Is Nothing OrElse fits(f)) Then
                                         tm.Stop()
                                         answered.Add(f)
+                                        ' A dialog shown again (a retry) is a new question.
+                                        AddHandler f.VisibleChanged, Sub() If Not f.Visible Then answered.Remove(f)
                                         done = True
                                         Try
                                             act(f)
@@ -189,6 +191,17 @@ Friend Module UI
     Function NewFile() As String
         Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sap")
     End Function
+
+    Function Titles(m As FormMain) As String()
+        Return Rows(m).Cast(Of DataRowView).Select(Function(r) CStr(r("Title"))).ToArray()
+    End Function
+
+    ''' <summary>Opens a file through File > Open with this password.</summary>
+    Sub OpenFile(m As FormMain, path As String, password As String)
+        AnswerFile(path)
+        AnswerPassword(password)
+        MenuButton(m, "File", "Open").PerformClick()
+    End Sub
 
     Function Rows(m As FormMain) As DataView
         Return CType(m.dgPassword.DataSource, DataView)
