@@ -136,9 +136,25 @@ Friend Module UI
         Dim m As New FormMain
         m.Show()
         WaitFor(startup)
+        m.Activate()
         Application.DoEvents()
         Return m
     End Function
+
+    ''' <summary>Runs xdotool (keys and mouse) while the windows take in its events as they come.</summary>
+    Sub Xdotool(args As String)
+        Dim p = Process.Start("xdotool", args)
+        WaitFor(Function() p.HasExited)
+        Dim sw = Stopwatch.StartNew()
+        WaitFor(Function() sw.ElapsedMilliseconds > 300)
+    End Sub
+
+    ''' <summary>Double-clicks a cell of the grid with the mouse.</summary>
+    Sub DoubleClickCell(m As FormMain, row As Integer, column As Integer)
+        Dim cell = m.dgPassword.GetCellBounds(row, column)
+        Dim p = m.dgPassword.PointToScreen(New Drawing.Point(cell.X + 5, cell.Y + cell.Height \ 2))
+        Xdotool(String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", p.X, p.Y))
+    End Sub
 
     Function Manager(m As FormMain) As CommandBarManager
         Return m.Controls.OfType(Of CommandBarManager).Single()
