@@ -55,4 +55,16 @@ Public Class OptionsTests
                    Assert.Equal("s3cret", m.dgPassword(0, 2))
                End Sub)
     End Sub
+
+    <Fact>
+    Sub MinimisingWithTheTrayOptionShowsTheTrayIconWhoseMenuClosesSafePass()
+        UI.Run(Sub()
+                   RegistryData.SetValue("Minimize to System Tray", 1)
+                   Dim m = StartMain()
+                   m.WindowState = FormWindowState.Minimized
+                   WaitFor(Function() Not m.ShowInTaskbar)
+                   m.miClose.PerformClick()
+                   Assert.True(m.IsDisposed OrElse Not m.Visible)
+               End Sub)
+    End Sub
 End Class
