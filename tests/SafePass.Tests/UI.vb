@@ -35,6 +35,7 @@ Friend Module UI
         work.Add(Sub()
                      Try
                          Registry.CurrentUser.DeleteSubKeyTree("Software\Elrara\SafePass", False)
+                         Watchdog()
                          body()
                          If failure IsNot Nothing Then Throw failure
                      Catch ex As Exception
@@ -46,6 +47,24 @@ Friend Module UI
                  End Sub)
         If Not done.Wait(60000) Then Throw New TimeoutException("The test did not end.")
         If err IsNot Nothing Then ExceptionDispatchInfo.Capture(err).Throw()
+    End Sub
+
+    ''' <summary>
+    ''' Fails a test that leaves a dialog unanswered, and closes its dialogs so that the tests after
+    ''' it can run.
+    ''' </summary>
+    Private Sub Watchdog()
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 30000}
+        AddHandler tm.Tick, Sub()
+                                tm.Stop()
+                                Dim dialogs = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToArray()
+                                failure = New TimeoutException("Unanswered: " & String.Join(", ", dialogs.Select(Function(f) f.Text)))
+                                For Each f In dialogs
+                                    f.Close()
+                                Next
+                            End Sub
+        timers.Add(tm)
+        tm.Start()
     End Sub
 
     Private Sub CleanUp()
