@@ -11,7 +11,8 @@ Public Class MainWindowTests
                    Assert.True(Manager(m).Visible AndAlso m.dgPassword.Visible AndAlso m.tbSearch.Visible)
                    Assert.Equal({"Title", "Username", "Password", "URL"}, m.dgPassword.TableStyles(0).GridColumnStyles.Cast(Of DataGridColumnStyle).Select(Function(c) c.HeaderText))
                    Assert.Equal("Rows: 0", m.sbp2.Text)
-                   Assert.Matches("^\S+ \d+\.\d+\.\d+$", m.Text)
+                   ' The program's name and version cut before its last part (the test host's here)
+                   Assert.StartsWith(Application.ProductName & " " & Application.ProductVersion.Substring(0, Application.ProductVersion.LastIndexOf(".")), m.Text)
                End Sub)
     End Sub
 

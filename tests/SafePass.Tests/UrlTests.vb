@@ -3,7 +3,7 @@ Public Class UrlTests
     Sub OpenUrlRunsRemoteDesktopAndTheBrowserStandIns()
         UI.Run(Sub()
                    Dim log = Path.GetTempFileName()
-                   Dim repo = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
+                   Dim repo = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(UI).Assembly.Location), "..", "..", "..", "..", ".."))
                    Environment.SetEnvironmentVariable("SAFEPASS_STUB_LOG", log)
                    Environment.SetEnvironmentVariable("PATH", Path.Combine(repo, "stubs", "bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
                    RegistryData.SetValue("Use Default Browser", 0)

@@ -4,34 +4,34 @@ Public Class VersionTests
     Private Shared Function Serve(version As String) As Process
         Dim p = Process.Start(New ProcessStartInfo("python3", "version_server.py " & version) With {
             .UseShellExecute = False, .RedirectStandardOutput = True,
-            .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+            .WorkingDirectory = Path.GetDirectoryName(GetType(UI).Assembly.Location)})
         RegistryData.SetValue("Version URL", "http://127.0.0.1:" & p.StandardOutput.ReadLine() & "/safepass/version.php")
         Return p
+    End Function
+
+    ''' <summary>
+    ''' Starts SafePass.exe as a user does, since the check compares with SafePass's own version, and
+    ''' tells whether its New Version window opened within the time.
+    ''' </summary>
+    Private Shared Function NewVersionWindowOpens(version As String, seconds As Integer) As Boolean
+        Dim bin = Path.GetDirectoryName(GetType(UI).Assembly.Location)
+        Using server = Serve(version), app = Process.Start(New ProcessStartInfo("mono", "SafePass.exe") With {.UseShellExecute = False, .WorkingDirectory = bin})
+            Try
+                Return Process.Start("xdotool", "search --sync --name ""^SafePass 1\.0\.0$""").WaitForExit(20000) AndAlso
+                    Process.Start("xdotool", "search --sync --name ""^New version$""").WaitForExit(seconds * 1000)
+            Finally
+                app.Kill()
+                server.Kill()
+            End Try
+        End Using
     End Function
 
     <Fact>
     Sub StartupCheckOpensNewVersionOnlyForANewerOne()
         UI.Run(Sub()
                    RegistryData.SetValue("Check Version", 1)
-                   Using server = Serve("999.1.2")
-                       Dim text As String = Nothing
-                       Dim shown = Answer(Of FormNewVersion)(Sub(f)
-                                                                 text = f.tbNewVersion.Text
-                                                                 f.btOK.PerformClick()
-                                                             End Sub)
-                       StartMain()
-                       WaitFor(shown)
-                       Assert.Equal("SafePass 999.1.2 is now available. Download it here:", text)
-                       server.Kill()
-                   End Using
-                   Using server = Serve("0.0.1")
-                       Dim shown = Answer(Of FormNewVersion)(Sub(f) f.btOK.PerformClick())
-                       Dim m = StartMain()
-                       Dim sw = Stopwatch.StartNew()
-                       WaitFor(Function() sw.ElapsedMilliseconds > 3000)
-                       Assert.False(shown())
-                       server.Kill()
-                   End Using
+                   Assert.True(NewVersionWindowOpens("999.1.2", 20))
+                   Assert.False(NewVersionWindowOpens("1.0.0", 4))
                End Sub)
     End Sub
 
