@@ -98,7 +98,7 @@ Public Class FileTests
                    ' Exit remembers the list for the next start.
                    m.Close()
                    m = StartMain()
-                   Dim recent = CType(Manager(m).CommandBars(0).Items(0), CommandBarMenu).Items.OfType(Of CommandBarMenu).Single(Function(i) i.Text = "&Recent Files")
+                   Dim recent = CType(MenuItem(m, "File", "Recent Files"), CommandBarMenu)
                    Assert.Equal({second, first}, recent.Items.Cast(Of CommandBarButton).Select(Function(b) b.Text))
                    IO.File.Delete(second)
                    Dim texts As New List(Of String)

@@ -31,7 +31,7 @@ Public Class OptionsTests
                    Dim shown As String = Nothing
                    SetOption(m, Sub(f) shown = String.Join(",", {f.cbMinimizeToSysTray, f.cbPromptForPassword, f.cbOpenLast, f.cbDefaultBrowser, f.cbCheckUpdate, f.cbRecentFileList, f.cbHidePassword}.Select(Function(c) c.Checked)), "Cancel")
                    Assert.Equal("True,True,True,False,True,True,False", shown)
-                   Dim recent = CType(Manager(m).CommandBars(0).Items(0), CommandBarMenu).Items.OfType(Of CommandBarMenu).Single(Function(i) i.Text = "&Recent Files")
+                   Dim recent = CType(MenuItem(m, "File", "Recent Files"), CommandBarMenu)
                    Assert.Equal(1, recent.Items.Count)
                    SetOption(m, Sub(f)
                                     f.tvOptions.SelectedNode = f.tvOptions.Nodes(0).Nodes(1)

@@ -179,16 +179,19 @@ Friend Module UI
         Return m.Controls.OfType(Of CommandBarManager).Single()
     End Function
 
-    ''' <summary>The button with this text in the menu bar's menus, found by its path.</summary>
-    Function MenuButton(m As FormMain, ParamArray path As String()) As CommandBarButton
+    ''' <summary>The item with this text in the menu bar's menus, found by its path.</summary>
+    Function MenuItem(m As FormMain, ParamArray path As String()) As CommandBarItem
+        Dim found As CommandBarItem = Nothing
         Dim items As CommandBarItemCollection = Manager(m).CommandBars(0).Items
-        For i = 0 To path.Length - 1
-            Dim name = path(i)
-            Dim found As CommandBarItem = items.Cast(Of CommandBarItem).First(Function(it) it.Text.Replace("&", "").TrimEnd("."c) = name)
-            If i = path.Length - 1 Then Return CType(found, CommandBarButton)
-            items = CType(found, CommandBarMenu).Items
+        For Each name In path
+            found = items.Cast(Of CommandBarItem).First(Function(it) it.Text.Replace("&", "").TrimEnd("."c) = name)
+            If TypeOf found Is CommandBarMenu Then items = CType(found, CommandBarMenu).Items
         Next
-        Return Nothing
+        Return found
+    End Function
+
+    Function MenuButton(m As FormMain, ParamArray path As String()) As CommandBarButton
+        Return CType(MenuItem(m, path), CommandBarButton)
     End Function
 
     ''' <summary>Answers the next open or save file dialog with this path.</summary>
