@@ -307,8 +307,9 @@ public class DataGridCustom : DataGrid
 		
     if (hti.Type == DataGrid.HitTestType.Cell & e.Button == MouseButtons.Left)
 		{
-			// Clicked on one cell
-			CurrentCell = new DataGridCell(hti.Row, hti.Column);
+			// Clicked on one cell: only its row is used. Column 0, since Mono's grid throws scrolling
+			// its horizontal bar to a last column that fills the width.
+			CurrentCell = new DataGridCell(hti.Row, 0);
 			SelectRow(CurrentCell);
 		}
     else if (hti.Type == DataGrid.HitTestType.ColumnHeader & e.Button == MouseButtons.Left)

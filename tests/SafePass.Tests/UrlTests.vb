@@ -12,10 +12,12 @@ Public Class UrlTests
                    m.dgPassword.ContextMenu.MenuItems(4).PerformClick()
                    AddEntry(m, "Web", "bob", "pw", "http://www.example.org/a b")
                    m.dgPassword.ContextMenu.MenuItems(4).PerformClick()
-                   WaitFor(Function() File.ReadAllLines(log).Length = 3)
+                   ' A double-click on the URL cell of the first row opens it too.
+                   DoubleClickCell(m, 0, 3)
+                   WaitFor(Function() File.ReadAllLines(log).Length = 5)
                    Dim lines = File.ReadAllLines(log)
-                   Assert.Contains("cmdkey.exe [/generic:server1] [/user:alice] [/pass:p""w \d]", lines)
-                   Assert.Contains("mstsc.exe [/v] [server1]", lines)
+                   Assert.Equal(2, lines.Count(Function(l) l = "cmdkey.exe [/generic:server1] [/user:alice] [/pass:p""w \d]"))
+                   Assert.Equal(2, lines.Count(Function(l) l = "mstsc.exe [/v] [server1]"))
                    Assert.Contains("iexplore.exe [http://www.example.org/a b]", lines)
                End Sub)
     End Sub
