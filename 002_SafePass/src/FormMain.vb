@@ -325,6 +325,8 @@ Public Class FormMain
             End While
             dgPassword_SelectedRowsChanged()
             dgPassword.Refresh()
+            ' Mono leaves the focus on the button just disabled, which then takes no keys.
+            dgPassword.Focus()
         End If
 
     End Sub
@@ -378,8 +380,7 @@ Public Class FormMain
 
     Private Sub EditRow()
         Dim dr As DataRow
-        Dim dc As DataGridCell = dgPassword.dgcLast
-        dr = CType(dgPassword.DataSource, DataView)(dc.RowNumber).Row
+        dr = CType(dgPassword.DataSource, DataView)(CInt(dgPassword.alSelected(0))).Row
 
         Dim f As New FormAddEdit
 

@@ -19,6 +19,8 @@ Public Class EntryTests
     Sub EditShowsTheSelectedEntryAndSavesOnlyOnOK()
         UI.Run(Sub()
                    Dim m = StartMain()
+                   AddEntry(m, "Bank", "bob", "pw")
+                   ' Edit takes the highlighted entry, here the one just added.
                    AddEntry(m, "Mail", "alice", "s3cret", "http://mail.example")
                    Dim shown As String = Nothing
                    Answer(Of FormAddEdit)(Sub(f)
@@ -28,7 +30,7 @@ Public Class EntryTests
                                           End Sub)
                    m.btEdit.PerformClick()
                    Assert.Equal("Edit:Mail,alice,s3cret,http://mail.example", shown)
-                   Assert.Equal("s3cret", Rows(m)(0)("Password"))
+                   Assert.Equal("s3cret", Rows(m)(1)("Password"))
                    ' F2 in the grid's context menu
                    Dim ok = Answer(Of FormAddEdit)(Sub(f)
                                               f.tbPassword.Text = "changed"
@@ -36,7 +38,7 @@ Public Class EntryTests
                                           End Sub)
                    m.dgPassword.ContextMenu.MenuItems(0).PerformClick()
                    Assert.True(ok())
-                   Assert.Equal("changed", Rows(m)(0)("Password"))
+                   Assert.Equal("changed", Rows(m)(1)("Password"))
                End Sub)
     End Sub
 End Class

@@ -10,15 +10,23 @@ Public Class GridJobTests
                    m.dgPassword.Focus()
                    Xdotool("keydown ctrl sleep 0.2 key a sleep 0.2 keyup ctrl")
                    Assert.Equal(3, m.dgPassword.alSelected.Count)
+                   ' Ctrl-click leaves Mail out.
+                   Dim cell = m.dgPassword.PointToScreen(m.dgPassword.GetCellBounds(1, 0).Location)
+                   Xdotool(String.Format("keydown ctrl sleep 0.2 mousemove {0} {1} click 1 sleep 0.2 keyup ctrl", cell.X + 5, cell.Y + 5))
+                   Assert.Equal(2, m.dgPassword.alSelected.Count)
                    Assert.False(m.btEdit.Enabled)
                    Assert.True(m.btDelete.Enabled)
                    AnswerMessage("No")
-                   m.btDelete.PerformClick()
+                   m.dgPassword.ContextMenu.MenuItems(5).PerformClick()
                    Assert.Equal(3, Rows(m).Count)
                    AnswerMessage("Yes")
-                   m.dgPassword.ContextMenu.MenuItems(5).PerformClick()
-                   Assert.Empty(Titles(m))
-                   Assert.Equal("Rows: 0", m.sbp2.Text)
+                   Dim button = m.btDelete.PointToScreen(New Drawing.Point(10, 10))
+                   Xdotool(String.Format("mousemove {0} {1} click 1", button.X, button.Y))
+                   Assert.Equal({"Mail"}, Titles(m))
+                   Assert.Equal("Rows: 1", m.sbp2.Text)
+                   ' The grid takes keys again.
+                   Xdotool("keydown ctrl sleep 0.2 key a sleep 0.2 keyup ctrl")
+                   Assert.Equal(1, m.dgPassword.alSelected.Count)
                End Sub)
     End Sub
 

@@ -148,11 +148,14 @@ Friend Module UI
         Next
     End Sub
 
-    ''' <summary>Starts SafePass's main window as Sub Main does and waits until it has been shown.</summary>
+    ''' <summary>
+    ''' Starts SafePass's main window as Sub Main does, at the top left of the screen so that the mouse
+    ''' reaches all of it, and waits until it has been shown.
+    ''' </summary>
     Function StartMain() As FormMain
         ' The test host's own first argument is taken for a file name to open: its password is refused.
         Dim startup = Answer(Of FormPassword)(Sub(f) f.btCancel.PerformClick())
-        Dim m As New FormMain
+        Dim m As New FormMain With {.StartPosition = FormStartPosition.Manual, .Location = Drawing.Point.Empty}
         m.Show()
         WaitFor(startup)
         m.Activate()
