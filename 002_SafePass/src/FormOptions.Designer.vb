@@ -67,7 +67,6 @@ Partial Class FormOptions
     '
     'btOK
     '
-    Me.btOK.DialogResult = System.Windows.Forms.DialogResult.OK
     Me.btOK.FlatStyle = System.Windows.Forms.FlatStyle.System
     Me.btOK.Location = New System.Drawing.Point(320, 256)
     Me.btOK.Name = "btOK"

@@ -97,7 +97,9 @@ Public Class FormOptions
     RegistryData.SetValue(cbHidePassword.Tag, RegistryData.FromBool(cbHidePassword.Checked))
     RegistryData.SetValue(cbRecentFileList.Tag, RegistryData.FromBool(cbRecentFileList.Checked))
     RegistryData.SetValue(cbCheckUpdate.Tag, RegistryData.FromBool(cbCheckUpdate.Checked))
-    Me.Close()
+    ' Set here, not on btOK: Mono closes the dialog for a button's DialogResult before its Click
+    ' handler runs, so OnClosing would register the hotkey before it is stored.
+    Me.DialogResult = DialogResult.OK
   End Sub
 
   Private Sub cbMinimizeToSysTray_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbMinimizeToSysTray.CheckedChanged

@@ -17,21 +17,37 @@ Public Class HotKeyTests
                End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Opens Options, presses these keys in the hotkey box and closes with this button. The result is
+    ''' the hotkey the box showed as it opened.
+    ''' </summary>
+    Private Shared Function SetHotKey(m As FormMain, keys As String, button As String) As String
+        Dim shown As String = Nothing
+        Answer(Of FormOptions)(Sub(f)
+                                   shown = f.tbHotKey1.Text
+                                   f.tvOptions.SelectedNode = f.tvOptions.Nodes(0).Nodes(0)
+                                   f.cbEnableHotkey.Checked = True
+                                   f.tbHotKey1.Focus()
+                                   Xdotool(keys)
+                                   Click(f, button)
+                               End Sub)
+        MenuButton(m, "Tools", "Options").PerformClick()
+        Return shown
+    End Function
+
     <Fact>
-    Sub OptionsClosesWithoutAHotkeyAndRegistersTheEnabledOne()
+    Sub AHotkeySetInOptionsWorksAtOnceAndCancelKeepsIt()
         UI.Run(Sub()
                    Dim m = StartMain()
                    Answer(Of FormOptions)(Sub(f) f.btCancel.PerformClick())
                    MenuButton(m, "Tools", "Options").PerformClick()
-                   RegistryData.SetValue("HotKey1 Modifier", CStr(Keys.Control Or Keys.Alt))
-                   RegistryData.SetValue("HotKey1 KeyCode", CStr(Keys.J))
-                   Answer(Of FormOptions)(Sub(f)
-                                              Assert.Equal("CTRL + ALT + J", f.tbHotKey1.Text)
-                                              f.cbEnableHotkey.Checked = True
-                                              f.btOK.PerformClick()
-                                          End Sub)
-                   MenuButton(m, "Tools", "Options").PerformClick()
-                   Assert.Equal(Keys.J, CType(m.hKeyRestore.iKey, Keys))
+                   SetHotKey(m, "keydown ctrl keydown alt sleep 0.2 key j sleep 0.2 keyup alt keyup ctrl", "OK")
+                   Assert.Equal(CStr(Keys.J), RegistryData.GetValue("HotKey1 KeyCode"))
+                   Press("ctrl+alt+j")
+                   WaitFor(Function() m.WindowState = FormWindowState.Minimized)
+                   Press("ctrl+alt+j")
+                   WaitFor(Function() m.WindowState = FormWindowState.Normal)
+                   Assert.Equal("CTRL + ALT + J", SetHotKey(m, "keydown ctrl keydown shift sleep 0.2 key k sleep 0.2 keyup shift keyup ctrl", "Cancel"))
                    Press("ctrl+alt+j")
                    WaitFor(Function() m.WindowState = FormWindowState.Minimized)
                End Sub)
