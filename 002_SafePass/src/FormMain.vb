@@ -62,6 +62,8 @@ Public Class FormMain
 
 #Region "Form Load"
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Mono raises Load again each time it recreates the window, as ShowInTaskbar changes do.
+        If rflFiles IsNot Nothing Then Exit Sub
         rflFiles = New RecentFileList(10)
         BuildMenu()
 
@@ -1132,6 +1134,8 @@ Public Class FormMain
 
             rflFiles.Save()
             hKeyRestore.Unregister()
+            ' Under Mono the finalizer of an undisposed tray icon can keep the process from ending.
+            niTray.Dispose()
 
             If strLastRDPTarget <> "" Then
                 System.Diagnostics.Process.Start("cmdkey.exe", "/delete:" & QuoteArgument(strLastRDPTarget))
@@ -1367,7 +1371,7 @@ Public Class FormMain
     End Sub
 
     Private Sub hKeyRestore_HotKeyPressed1(ByVal iModifiers As Integer, ByVal iKey As Integer) Handles hKeyRestore.HotKeyPressed
-        If Me.WindowState = FormWindowState.Minimized Then
+        If Me.WindowState = FormWindowState.Minimized Or Not Me.ShowInTaskbar Then
             RestoreWindow()
         Else
             Me.WindowState = FormWindowState.Minimized
@@ -1375,7 +1379,8 @@ Public Class FormMain
     End Sub
 
     Private Sub RestoreWindow()
-        If Me.WindowState = FormWindowState.Minimized Then
+        ' ShowInTaskbar is False only in the tray, where Mono's recreated window reports Normal.
+        If Me.WindowState = FormWindowState.Minimized Or Not Me.ShowInTaskbar Then
             Dim f As New FormPassword(False, Application.ProductName)
             f.ShowInTaskbar = True
             f.StartPosition = FormStartPosition.CenterScreen
@@ -1407,6 +1412,11 @@ Public Class FormMain
             If blnCorrectPassword Then
                 Me.WindowState = FormWindowState.Normal
                 Me.ShowInTaskbar = True
+                ' Mono stacks the children of the window it recreates in reverse order, the group box
+                ' over the grid: each is brought to the front again, the last one first.
+                For Each c As Control In Me.Controls.Cast(Of Control)().Reverse().ToArray()
+                    c.BringToFront()
+                Next
                 Me.niTray.Visible = False
                 Me.Activate()
             End If

@@ -57,10 +57,45 @@ Public Class OptionsTests
     End Sub
 
     <Fact>
-    Sub MinimisingWithTheTrayOptionShowsTheTrayIconWhoseMenuClosesSafePass()
+    Sub TheTrayIconRestoresTheWindowForTheFilesPasswordAndItsMenuClosesSafePass()
         UI.Run(Sub()
                    RegistryData.SetValue("Minimize to System Tray", 1)
+                   RegistryData.SetValue("Prompt For Password", 1)
+                   RegistryData.SetValue("Enable Global Hotkey", 1)
+                   RegistryData.SetValue("HotKey1 Modifier", CStr(Keys.Control Or Keys.Shift))
+                   RegistryData.SetValue("HotKey1 KeyCode", CStr(Keys.K))
                    Dim m = StartMain()
+                   AddEntry(m, "Mail", "alice", "s3cret")
+                   SaveAs(m, NewFile(), "pw")
+                   m.WindowState = FormWindowState.Minimized
+                   WaitFor(Function() Not m.ShowInTaskbar)
+                   ' A double-click on the icon, which trayer holds at the screen's bottom right corner
+                   Dim texts As New List(Of String)
+                   Answer(Of FormPassword)(Sub(f)
+                                               AnswerMessage("Retry", texts)
+                                               AnswerPassword("pw")
+                                               f.tbPassword.Text = "wrong"
+                                               f.btOK.PerformClick()
+                                           End Sub)
+                   Dim screen = Windows.Forms.Screen.PrimaryScreen.Bounds
+                   Xdotool(String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", screen.Right - 13, screen.Bottom - 13))
+                   WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
+                   Assert.Equal({"Wrong password"}, texts)
+                   ' The grid shows on the screen again, over its group box.
+                   Dim gridShown = Function()
+                                       Using b As New Drawing.Bitmap(1, 1), g = Drawing.Graphics.FromImage(b)
+                                           g.CopyFromScreen(m.dgPassword.PointToScreen(New Drawing.Point(m.dgPassword.Width \ 2, m.dgPassword.Height - 10)), Drawing.Point.Empty, New Drawing.Size(1, 1))
+                                           Return b.GetPixel(0, 0).ToArgb() = m.dgPassword.BackgroundColor.ToArgb()
+                                       End Using
+                                   End Function
+                   WaitFor(gridShown)
+                   ' The hotkey restores it from the tray too.
+                   m.WindowState = FormWindowState.Minimized
+                   WaitFor(Function() Not m.ShowInTaskbar)
+                   AnswerPassword("pw")
+                   Process.Start("xdotool", "key ctrl+shift+k").WaitForExit()
+                   WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
+                   WaitFor(gridShown)
                    m.WindowState = FormWindowState.Minimized
                    WaitFor(Function() Not m.ShowInTaskbar)
                    m.miClose.PerformClick()
