@@ -27,12 +27,7 @@ Public Class FileTests
                    Assert.Empty(Titles(m))
                    ' A wrong password loads nothing; Retry asks again.
                    AnswerFile(file)
-                   Answer(Of FormPassword)(Sub(f)
-                                               AnswerMessage("Retry", texts)
-                                               AnswerPassword("pw1")
-                                               f.tbPassword.Text = "wrong"
-                                               f.btOK.PerformClick()
-                                           End Sub)
+                   AnswerWrongPasswordThenRetry("pw1", texts)
                    MenuButton(m, "File", "Open").PerformClick()
                    Assert.Equal("Decryption failed! File could not be opened.", texts(1))
                    Assert.Equal({"Bank", "Mail"}, Titles(m))

@@ -71,12 +71,7 @@ Public Class OptionsTests
                    WaitFor(Function() Not m.ShowInTaskbar)
                    ' A double-click on the icon, which trayer holds at the screen's bottom right corner
                    Dim texts As New List(Of String)
-                   Answer(Of FormPassword)(Sub(f)
-                                               AnswerMessage("Retry", texts)
-                                               AnswerPassword("pw")
-                                               f.tbPassword.Text = "wrong"
-                                               f.btOK.PerformClick()
-                                           End Sub)
+                   AnswerWrongPasswordThenRetry("pw", texts)
                    Dim screen = Windows.Forms.Screen.PrimaryScreen.Bounds
                    Xdotool(String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", screen.Right - 13, screen.Bottom - 13))
                    WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)

@@ -222,6 +222,19 @@ Friend Module UI
                                        End Sub)
     End Function
 
+    ''' <summary>
+    ''' Answers the next password dialog with a wrong password, the message that follows with Retry (its
+    ''' text goes to the list) and the dialog shown again with this password.
+    ''' </summary>
+    Sub AnswerWrongPasswordThenRetry(password As String, texts As List(Of String))
+        Answer(Of FormPassword)(Sub(f)
+                                    AnswerMessage("Retry", texts)
+                                    AnswerPassword(password)
+                                    f.tbPassword.Text = "wrong"
+                                    f.btOK.PerformClick()
+                                End Sub)
+    End Sub
+
     ''' <summary>Saves the entries to a new file through File > Save As.</summary>
     Sub SaveAs(m As FormMain, path As String, password As String)
         AnswerFile(path)
