@@ -88,7 +88,7 @@ Public Class OptionsTests
                    m.WindowState = FormWindowState.Minimized
                    WaitFor(Function() Not m.ShowInTaskbar)
                    AnswerPassword("pw")
-                   Process.Start("xdotool", "key ctrl+shift+k").WaitForExit()
+                   Xdotool("key ctrl+shift+k")
                    WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
                    WaitFor(gridShown)
                    m.WindowState = FormWindowState.Minimized
