@@ -1187,7 +1187,12 @@ Public Class FormMain
                 End If
             Else
                 If RegistryData.GetValue("Use Default Browser", True) Then
-                    System.Diagnostics.Process.Start(strURL)
+                    ' Mono 6 does not hand a URL given to Process.Start to the desktop's opener: xdg-open gets it.
+                    If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                        System.Diagnostics.Process.Start("xdg-open", QuoteArgument(strURL))
+                    Else
+                        System.Diagnostics.Process.Start(strURL)
+                    End If
                 Else
                     Dim process As New System.Diagnostics.ProcessStartInfo With {
                         .FileName = "iexplore.exe",
