@@ -225,6 +225,12 @@ Public Class FormMain
         If niTray IsNot Nothing Then
             If CBool(RegistryData.GetValue("Minimize to System Tray")) And Me.WindowState = FormWindowState.Minimized Then
                 Me.ShowInTaskbar = False
+                ' Mono shows the icon again in its hidden window, at the size its old tray slot shrank it to,
+                ' and then shrinks it to 2x2 in the new slot: the icon gets a new window each time it is shown.
+                If Not niTray.Visible Then
+                    Dim fIcon As Form = TryCast(GetType(NotifyIcon).GetField("window", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(niTray), Form)
+                    If fIcon IsNot Nothing Then GetType(Control).GetMethod("RecreateHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fIcon, Nothing)
+                End If
                 niTray.Visible = True
             Else
                 Me.ShowInTaskbar = True

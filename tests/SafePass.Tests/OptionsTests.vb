@@ -69,13 +69,6 @@ Public Class OptionsTests
                    SaveAs(m, NewFile(), "pw")
                    m.WindowState = FormWindowState.Minimized
                    WaitFor(Function() Not m.ShowInTaskbar)
-                   ' A double-click on the icon, which trayer holds at the screen's bottom right corner
-                   Dim texts As New List(Of String)
-                   AnswerWrongPasswordThenRetry("pw", texts)
-                   Dim screen = Windows.Forms.Screen.PrimaryScreen.Bounds
-                   Xdotool(String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", screen.Right - 13, screen.Bottom - 13))
-                   WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
-                   Assert.Equal({"Wrong password"}, texts)
                    ' The grid shows on the screen again, over its group box.
                    Dim gridShown = Function()
                                        Using b As New Drawing.Bitmap(1, 1), g = Drawing.Graphics.FromImage(b)
@@ -83,10 +76,20 @@ Public Class OptionsTests
                                            Return b.GetPixel(0, 0).ToArgb() = m.dgPassword.BackgroundColor.ToArgb()
                                        End Using
                                    End Function
-                   WaitFor(gridShown)
+                   ' A double-click on the icon, which trayer holds at the screen's bottom right corner,
+                   ' in round trip after round trip: the icon can be clicked each time.
+                   Dim texts As New List(Of String)
+                   Dim screen = Windows.Forms.Screen.PrimaryScreen.Bounds
+                   For i = 1 To 10
+                       If i = 1 Then AnswerWrongPasswordThenRetry("pw", texts) Else AnswerPassword("pw")
+                       Xdotool(String.Format("mousemove {0} {1} click --repeat 2 --delay 80 1", screen.Right - 13, screen.Bottom - 13))
+                       WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
+                       WaitFor(gridShown)
+                       m.WindowState = FormWindowState.Minimized
+                       WaitFor(Function() Not m.ShowInTaskbar)
+                   Next
+                   Assert.Equal({"Wrong password"}, texts)
                    ' The hotkey restores it from the tray too.
-                   m.WindowState = FormWindowState.Minimized
-                   WaitFor(Function() Not m.ShowInTaskbar)
                    AnswerPassword("pw")
                    Xdotool("key ctrl+shift+k")
                    WaitFor(Function() m.ShowInTaskbar AndAlso m.WindowState = FormWindowState.Normal)
