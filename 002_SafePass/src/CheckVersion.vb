@@ -41,10 +41,10 @@ Public Class CheckVersion
         Dim blnError As Boolean
         Dim strResult As String = ""
         Dim p() As Object
+        Dim hwrsWebResponse As HttpWebResponse = Nothing
 
         Try
             Dim hwrqWebRequest As HttpWebRequest
-            Dim hwrsWebResponse As HttpWebResponse
 
             Dim sReceivem As Stream
             Dim sreReadStream As StreamReader
@@ -80,6 +80,9 @@ Public Class CheckVersion
         Catch ex As Exception
             ' General Exception 
             blnError = True
+        Finally
+            ' Closing the response closes its stream and connection too, when reading the body failed.
+            If hwrsWebResponse IsNot Nothing Then hwrsWebResponse.Close()
         End Try
         ' Cross thread Invoke
         p = New Object() {strResult, blnError, blnTimeout}

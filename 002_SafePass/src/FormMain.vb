@@ -662,11 +662,6 @@ Public Class FormMain
                     b = dataStream.ReadByte
                 Loop
 
-                dsSafePass.Tables("password").Rows.Clear()
-                dsSafePass.Tables("properties").Rows.Clear()
-                dsSafePass.EnforceConstraints = True
-                dsSafePass.AcceptChanges()
-                dgPassword.Enabled = False
                 msData.Position = 0
 
                 Dim crypt As New System.Security.Cryptography.MD5CryptoServiceProvider()
@@ -676,6 +671,11 @@ Public Class FormMain
 
                 ' Check data integrity
                 If EqualHash(arrDataHash, arrKeyHash) Then
+                    dsSafePass.Tables("password").Rows.Clear()
+                    dsSafePass.Tables("properties").Rows.Clear()
+                    dsSafePass.EnforceConstraints = True
+                    dsSafePass.AcceptChanges()
+                    dgPassword.Enabled = False
                     msData.Position = 0
                     Using myXmlReader As XmlReader = XmlReader.Create(msData)
                         dgPassword.Enabled = False
@@ -700,12 +700,11 @@ Public Class FormMain
                     If CType(dgPassword.DataSource, DataView).Count > 0 Then
                         dgPassword.Reset()
                     End If
+                    dsSafePass.AcceptChanges()
                     bSuccess = True
                 End If
 
                 dataStream.Close()
-
-                dsSafePass.AcceptChanges()
 
                 dgPassword.Enabled = True
 
@@ -789,6 +788,7 @@ Public Class FormMain
             End If
             If dr = DialogResult.Yes Then
                 cbbSave_Click(Nothing, Nothing)
+                If HasChanged() Then Exit Sub
             End If
         End If
         If ofdMain.ShowDialog = DialogResult.OK Then
@@ -948,13 +948,14 @@ Public Class FormMain
 
     Private Sub cbbImportFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If ofdImport.ShowDialog = DialogResult.OK Then
-            Dim reader As StreamReader
+            Dim reader As StreamReader = Nothing
             Try
                 reader = New StreamReader(ofdImport.FileName, System.Text.Encoding.Default)
                 Import(reader.ReadToEnd)
-                reader.Close()
             Catch ex As Exception
                 MessageBox.Show("File could not be opened.", "Open", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Finally
+                If reader IsNot Nothing Then reader.Close()
             End Try
 
         End If
@@ -974,18 +975,20 @@ Public Class FormMain
 
             Try
                 fs = New FileStream(sfdExport.FileName, FileMode.Create)
+                ' The file is closed on a write error too; a second error as it closes is caught below.
+                Using fs
+                    reader = New StreamWriter(fs, System.Text.Encoding.Default)
 
-                reader = New StreamWriter(fs, System.Text.Encoding.Default)
+                    For Each dr As DataRow In dsSafePass.Tables("password").Select("", "Title")
+                        reader.WriteLine(dr.Item(0) & vbTab & dr.Item(1) & vbTab & dr.Item(2) & vbTab & dr.Item(3))
+                        intRows += 1
+                    Next
 
-                For Each dr As DataRow In dsSafePass.Tables("password").Select("", "Title")
-                    reader.WriteLine(dr.Item(0) & vbTab & dr.Item(1) & vbTab & dr.Item(2) & vbTab & dr.Item(3))
-                    intRows += 1
-                Next
+                    reader.Flush()
 
-                reader.Flush()
-
-                reader.Close()
-                fs.Close()
+                    reader.Close()
+                    fs.Close()
+                End Using
 
                 sbp1.Text = CStr(intRows) & " row" & IIf(intRows > 1, "s", "") & " exported"
 
@@ -1003,6 +1006,7 @@ Public Class FormMain
             End If
             If dr = DialogResult.Yes Then
                 cbbSave_Click(Nothing, Nothing)
+                If HasChanged() Then Exit Sub
             End If
         End If
         dgPassword.UnselectAll()
@@ -1020,6 +1024,16 @@ Public Class FormMain
     Private Sub cbbRecentFileList_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim _mnu As Reflector.UserInterface.CommandBarButton = CType(sender, Reflector.UserInterface.CommandBarButton)
         If rflFiles.CheckFile(_mnu.Text, True) Then
+            If HasChanged() Then
+                Dim dr As DialogResult = MessageBox.Show("The data has changed. Do you want to save the changes?", "SafePass", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation)
+                If dr = DialogResult.Cancel Then
+                    Exit Sub
+                End If
+                If dr = DialogResult.Yes Then
+                    cbbSave_Click(Nothing, Nothing)
+                    If HasChanged() Then Exit Sub
+                End If
+            End If
             OpenFile(_mnu.Text)
         Else
             MessageBox.Show(_mnu.Text & " does not exist.", "Open", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -1129,6 +1143,7 @@ Public Class FormMain
                 e.Cancel = True
             ElseIf buttonPressed = DialogResult.Yes Then
                 cbbSave_Click(Nothing, Nothing)
+                e.Cancel = HasChanged()
             End If
         End If
 
@@ -1144,7 +1159,7 @@ Public Class FormMain
             niTray.Dispose()
 
             If strLastRDPTarget <> "" Then
-                System.Diagnostics.Process.Start("cmdkey.exe", "/delete:" & QuoteArgument(strLastRDPTarget))
+                System.Diagnostics.Process.Start("cmdkey.exe", "/delete:" & QuoteArgument("TERMSRV/" & strLastRDPTarget))
             End If
         End If
     End Sub
@@ -1165,12 +1180,12 @@ Public Class FormMain
                 End If
                 If strLastRDPTarget <> "" And strLastRDPTarget <> strTargetname Then
                     ' Clenup previous target
-                    System.Diagnostics.Process.Start("cmdkey.exe", "/delete:" & QuoteArgument(strLastRDPTarget))
+                    System.Diagnostics.Process.Start("cmdkey.exe", "/delete:" & QuoteArgument("TERMSRV/" & strLastRDPTarget))
                 End If
                 ' Save current target, remove later
                 strLastRDPTarget = strTargetname
                 ' Add current credentials
-                System.Diagnostics.Process.Start("cmdkey.exe", "/generic:" & QuoteArgument(strTargetname) & " /user:" & QuoteArgument(strUsername) & " /pass:" & QuoteArgument(strPassword))
+                System.Diagnostics.Process.Start("cmdkey.exe", "/generic:" & QuoteArgument("TERMSRV/" & strTargetname) & " /user:" & QuoteArgument(strUsername) & " /pass:" & QuoteArgument(strPassword))
                 System.Diagnostics.Process.Start("mstsc.exe", "/v " & QuoteArgument(strTargetname))
             ElseIf IO.Path.GetExtension(strURL) = ".sap" Then
                 If Not IO.File.Exists(strURL) Then
@@ -1187,6 +1202,7 @@ Public Class FormMain
                         End If
                         If dr = DialogResult.Yes Then
                             cbbSave_Click(Nothing, Nothing)
+                            If HasChanged() Then Exit Sub
                         End If
                     End If
                     OpenFile(strURL, strPassword)
@@ -1339,7 +1355,7 @@ Public Class FormMain
         dr("Value") = Application.ProductVersion.Substring(0, Application.ProductVersion.LastIndexOf("."))
         dsSafePass.Tables("properties").Rows.Add(dr)
 
-        dsSafePass.AcceptChanges()
+        dsSafePass.Tables("properties").AcceptChanges()
     End Sub
 
     Private Function GetDataVersion() As String

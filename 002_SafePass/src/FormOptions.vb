@@ -186,7 +186,7 @@ Public Class FormOptions
   Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
     ' This runs for both OK and Cancel. It re-registers from the stored registry values, not the
     ' controls, so Cancel brings back the previously saved hotkey.
-    If CBool(RegistryData.GetValue(cbEnableHotkey.Tag, True)) Then
+    If CBool(RegistryData.GetValue(cbEnableHotkey.Tag, False)) Then
       CType(Me.Owner, FormMain).hKeyRestore.Register(CInt(RegistryData.GetValue("HotKey1 Modifier", 0)), CInt(RegistryData.GetValue("HotKey1 KeyCode", 0)))
     End If
   End Sub

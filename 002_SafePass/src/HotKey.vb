@@ -84,6 +84,9 @@ Public Class HotKey
 			Me.iKey = iKey
 			Return True
 		Else
+			' Nothing is registered: the atom goes at once, as Unregister would not delete it.
+			GlobalDeleteAtom(Me.iAtom)
+			Me.iAtom = 0
 			Return False
 		End If
 	End Function

@@ -57,7 +57,8 @@ Public Class Images
 
 	' Fill image list
 	Private Sub Fill()
-		Dim bmpImage As New Bitmap(Assembly.GetExecutingAssembly.GetManifestResourceStream("SafePass.Icons.png"))
+		Dim sImage As IO.Stream = Assembly.GetExecutingAssembly.GetManifestResourceStream("SafePass.Icons.png")
+		Dim bmpImage As New Bitmap(sImage)
 		' Each icon is Height pixels square; for example, a 608 x 16 strip holds 38 icons.
 		Dim intBitmaps As Integer = bmpImage.Width / bmpImage.Height
 		Dim rcEntry As New Rectangle(0, 0, bmpImage.Height, bmpImage.Height)
@@ -73,6 +74,9 @@ Public Class Images
 			rcEntry.X += bmpImage.Height
 			dtImage.Rows.Add(rowImage)
 		Next
+		' The clones stand alone: the strip and its stream are let go of.
+		bmpImage.Dispose()
+		sImage.Close()
 	End Sub
 
 	' Return icon

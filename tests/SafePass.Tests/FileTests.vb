@@ -37,21 +37,26 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Sub AFileWithADamagedBodyIsRefused()
+    Sub AFileWithADamagedBodyIsRefusedAndTheEntriesInMemoryStay()
         UI.Run(Sub()
                    Dim file = NewFile()
                    Dim m = StartMain()
                    AddEntry(m, "Mail", "alice", "s3cret")
                    SaveAs(m, file, "pw1")
-                   MenuButton(m, "File", "New").PerformClick()
+                   AddEntry(m, "Bank", "bob", "pw")
                    Dim bytes = IO.File.ReadAllBytes(file)
                    bytes(100) = CByte(bytes(100) Xor 1)
                    IO.File.WriteAllBytes(file, bytes)
                    Dim texts As New List(Of String)
-                   AnswerMessage("Cancel", texts)
+                   ' No to saving the changes first, then Cancel after the failure
+                   Answer(Of Form)(Sub(f)
+                                       AnswerMessage("Cancel", texts)
+                                       Click(f, "No")
+                                   End Sub, Function(f) f.GetType().Name = "MessageBoxForm")
                    OpenFile(m, file, "pw1")
                    Assert.Equal({"Decryption failed! File could not be opened."}, texts)
-                   Assert.Empty(Titles(m))
+                   Assert.Equal({"Bank", "Mail"}, Titles(m))
+                   Assert.True(m.dsSafePass.HasChanges())
                End Sub)
     End Sub
 
@@ -78,6 +83,16 @@ Public Class FileTests
                    MenuButton(m, "File", "New").PerformClick()
                    OpenFile(m, file, "pw1")
                    Assert.Equal({"Bank", "Mail", "Shop"}, Titles(m))
+                   ' A save that fails leaves the entries to be saved.
+                   AddEntry(m, "Zoo", "dave", "pw")
+                   IO.File.Delete(file)
+                   IO.Directory.CreateDirectory(file)
+                   texts.Clear()
+                   AnswerMessage("OK", texts)
+                   AnswerMessage("OK", texts)
+                   MenuButton(m, "File", "Save").PerformClick()
+                   Assert.Equal("Encryption failed! File could not be saved.", texts.Last())
+                   Assert.True(m.dsSafePass.HasChanges())
                End Sub)
     End Sub
 
@@ -101,6 +116,13 @@ Public Class FileTests
                    CType(recent.Items(0), CommandBarButton).PerformClick()
                    Assert.Equal({second & " does not exist."}, texts)
                    Assert.Equal({first}, recent.Items.Cast(Of CommandBarButton).Select(Function(b) b.Text))
+                   ' Changed data is offered for saving first; Cancel keeps it.
+                   AddEntry(m, "Three", "a", "b")
+                   AnswerMessage("Cancel", texts)
+                   CType(recent.Items(0), CommandBarButton).PerformClick()
+                   Assert.Equal("The data has changed. Do you want to save the changes?", texts(1))
+                   Assert.Equal({"Three"}, Titles(m))
+                   AnswerMessage("No")
                    AnswerPassword("pw")
                    CType(recent.Items(0), CommandBarButton).PerformClick()
                    Assert.Equal({"One"}, Titles(m))

@@ -35,6 +35,11 @@ Public Class MainWindowTests
                    AnswerMessage("Cancel")
                    MenuButton(m, "File", "New").PerformClick()
                    Assert.Equal(1, Rows(m).Count)
+                   ' Yes with the save cancelled keeps it too.
+                   AnswerMessage("Yes")
+                   Answer(Of Form)(Sub(f) Click(f, "Cancel"), Function(f) f.GetType().Name = "DialogForm")
+                   MenuButton(m, "File", "New").PerformClick()
+                   Assert.Equal(1, Rows(m).Count)
                    AnswerMessage("No")
                    MenuButton(m, "File", "New").PerformClick()
                    Assert.Equal(0, Rows(m).Count)

@@ -103,6 +103,12 @@ Public Class TransferTests
                    MenuButton(m, "File", "Exit").PerformClick()
                    Assert.Equal({"The data has changed. Do you want to save the changes?"}, texts)
                    Assert.True(m.Visible)
+                   ' Yes, then cancelling the save, keeps SafePass open with its data.
+                   AnswerMessage("Yes")
+                   Answer(Of Form)(Sub(f) Click(f, "Cancel"), Function(f) f.GetType().Name = "DialogForm")
+                   MenuButton(m, "File", "Exit").PerformClick()
+                   Assert.True(m.Visible)
+                   Assert.Equal({"Mail"}, Titles(m))
                    AnswerMessage("No")
                    MenuButton(m, "File", "Exit").PerformClick()
                    Assert.False(m.Visible)

@@ -17,7 +17,7 @@ Public Class UrlTests
                    DoubleClickCell(m, 0, 3)
                    WaitFor(Function() File.ReadAllLines(log).Length = 6)
                    Dim lines = File.ReadAllLines(log)
-                   Assert.Equal(2, lines.Count(Function(l) l = "cmdkey.exe [/generic:server1] [/user:alice] [/pass:p""w \d]"))
+                   Assert.Equal(2, lines.Count(Function(l) l = "cmdkey.exe [/generic:TERMSRV/server1] [/user:alice] [/pass:p""w \d]"))
                    Assert.Equal(2, lines.Count(Function(l) l = "mstsc.exe [/v] [server1]"))
                    Assert.Contains("xdg-open [http://www.example.org/a b]", lines)
                    Assert.Contains("iexplore.exe [http://www.example.org/a b]", lines)
