@@ -82,6 +82,7 @@ public class DataGridCustom : DataGrid
 		int iRowCtr = this.BindingContext[DataSource, DataMember].Count;
 		// Temporarily set ReadOnly to be true so that width is not calculate for arrow character is appened by the system
 		TableStyles[0].RowHeadersVisible = false;
+        bool blnReadOnly = ReadOnly;
         ReadOnly = true;
 		iGridWidth = Width - 4;
         if (blnVScrollBarVisible == true)
@@ -97,6 +98,7 @@ public class DataGridCustom : DataGrid
             TableStyles[0].GridColumnStyles[i].Width = (int)Math.Round(Math.Round(iGridWidth / (double)iCount, 0));
         }
         graphics.Dispose();
+        sf.Dispose();
 
     // Readjust column size if it doesn't fill the whole grid
     iTotalWidth = GetTotalWidth();
@@ -116,6 +118,7 @@ public class DataGridCustom : DataGrid
         alSelected.Clear();
         // Add Column Width Changed Handler
         AddColumnWidthChangedHandler(iCount);
+        ReadOnly = blnReadOnly;
   }
 
   private void OnColumnWidthChanged(object sender, EventArgs e)
@@ -292,6 +295,7 @@ public class DataGridCustom : DataGrid
 				}
 			}
 		}
+		base.Refresh();
 	}
 
 	protected override void OnMouseDown(MouseEventArgs e)

@@ -68,6 +68,8 @@ public class DataGridTextBoxColumnCustom : DataGridTextBoxColumn, Interfaces.IDa
                     }
                 }
 
+            g.Dispose();
+            sf.Dispose();
             return iDGCColWidth;
 		}
 
@@ -77,10 +79,12 @@ public class DataGridTextBoxColumnCustom : DataGridTextBoxColumn, Interfaces.IDa
 		{
 			if (!(dg == null))
 			{
+                // The brush made for this cell, disposed once the cell is drawn
+                Brush brushCell = null;
                 if (!(dgc == null))
 				{
 					try {
-                        foreBrush = new SolidBrush(dgc.Invoke(rowNum, iCol, dg));
+                        foreBrush = brushCell = new SolidBrush(dgc.Invoke(rowNum, iCol, dg));
                     }catch (Exception ex) { 
                         ProjectData.SetProjectError(ex);
 						ProjectData.ClearProjectError();
@@ -104,6 +108,10 @@ public class DataGridTextBoxColumnCustom : DataGridTextBoxColumn, Interfaces.IDa
 						ProjectData.ClearProjectError();
 					}
 
+				}
+				if (brushCell != null)
+				{
+					brushCell.Dispose();
 				}
 			}
 			else
