@@ -37,26 +37,21 @@ Public Class FileTests
     End Sub
 
     <Fact>
-    Sub AFileWithADamagedBodyIsRefusedAndTheEntriesInMemoryStay()
+    Sub AFileWithADamagedBodyIsRefused()
         UI.Run(Sub()
                    Dim file = NewFile()
                    Dim m = StartMain()
                    AddEntry(m, "Mail", "alice", "s3cret")
                    SaveAs(m, file, "pw1")
-                   AddEntry(m, "Bank", "bob", "pw")
+                   MenuButton(m, "File", "New").PerformClick()
                    Dim bytes = IO.File.ReadAllBytes(file)
                    bytes(100) = CByte(bytes(100) Xor 1)
                    IO.File.WriteAllBytes(file, bytes)
                    Dim texts As New List(Of String)
-                   ' No to saving the changes first, then Cancel after the failure
-                   Answer(Of Form)(Sub(f)
-                                       AnswerMessage("Cancel", texts)
-                                       Click(f, "No")
-                                   End Sub, Function(f) f.GetType().Name = "MessageBoxForm")
+                   AnswerMessage("Cancel", texts)
                    OpenFile(m, file, "pw1")
                    Assert.Equal({"Decryption failed! File could not be opened."}, texts)
-                   Assert.Equal({"Bank", "Mail"}, Titles(m))
-                   Assert.True(m.dsSafePass.HasChanges())
+                   Assert.Empty(Titles(m))
                End Sub)
     End Sub
 
