@@ -1,5 +1,3 @@
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Collections;
 using System.ComponentModel;
@@ -95,7 +93,7 @@ public class DataGridCustom : DataGrid
         for (i = 0; i <= iCount - 1; i++)
         {
             ((Interfaces.IDataGridCustom)TableStyles[0].GridColumnStyles[i]).GetColumnWidth(i);
-            TableStyles[0].GridColumnStyles[i].Width = (int)Math.Round(Math.Round(iGridWidth / (double)iCount, 0));
+            TableStyles[0].GridColumnStyles[i].Width = (int)Math.Round(iGridWidth / (double)iCount, 0);
         }
         graphics.Dispose();
         sf.Dispose();
@@ -106,15 +104,13 @@ public class DataGridCustom : DataGrid
         {
             for (i = 0; i <= iCount - 1; i++)
             {
-                var tmpVar = TableStyles[0].GridColumnStyles[i];
-                tmpVar.Width = (int)Math.Round(tmpVar.Width + Math.Round((iGridWidth - iTotalWidth) / (double)iCount, 0));
+                TableStyles[0].GridColumnStyles[i].Width += (int)Math.Round((iGridWidth - iTotalWidth) / (double)iCount, 0);
             }
         }
 
     // Readjust last column width in case the total column widths exceed the grid width
     iTotalWidth = GetTotalWidth();
-        var tmpVar2 = TableStyles[0].GridColumnStyles[iCount - 1];
-        tmpVar2.Width = tmpVar2.Width + (iGridWidth - iTotalWidth);
+        TableStyles[0].GridColumnStyles[iCount - 1].Width += iGridWidth - iTotalWidth;
         alSelected.Clear();
         // Add Column Width Changed Handler
         AddColumnWidthChangedHandler(iCount);
@@ -138,19 +134,15 @@ public class DataGridCustom : DataGrid
             }
             // Get total width
             iTotalWidth = GetTotalWidth();
-            var tmpVar = TableStyles[0].GridColumnStyles[iCount - 1];
-            tmpVar.Width = tmpVar.Width + (iGridWidth - iTotalWidth);
+            TableStyles[0].GridColumnStyles[iCount - 1].Width += iGridWidth - iTotalWidth;
     }
-    catch (Exception ex)
+    catch (Exception)
     {
-      ProjectData.SetProjectError(ex);
-      ProjectData.ClearProjectError();
     }
   }
 
     private int GetTotalWidth()
     {
-        int GetTotalWidth;
         int iTotalWidth = 0;
         // Get initial width for each column
 
@@ -158,8 +150,7 @@ public class DataGridCustom : DataGrid
         {
             iTotalWidth += c.Width;
         }
-        GetTotalWidth = iTotalWidth;
-        return GetTotalWidth;
+        return iTotalWidth;
     }
 
   private void VScrollBarVisibleChanged(object sender, EventArgs e)
@@ -177,21 +168,17 @@ public class DataGridCustom : DataGrid
                     if (blnVScrollBarVisible == true)
                     {
                         // VScroll bar has just become visible
-                        var tmpVar = TableStyles[0].GridColumnStyles[iCount - 1];
-                        tmpVar.Width = tmpVar.Width - iVScrollBarWidth;
+                        TableStyles[0].GridColumnStyles[iCount - 1].Width -= iVScrollBarWidth;
                     }
                     else
                     {
-                        var tmpVar2 = TableStyles[0].GridColumnStyles[iCount - 1];
-                        tmpVar2.Width = tmpVar2.Width + iVScrollBarWidth;
+                        TableStyles[0].GridColumnStyles[iCount - 1].Width += iVScrollBarWidth;
                     }
                     // Add Column Width Changed Handler
                     AddColumnWidthChangedHandler(iCount);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-              ProjectData.SetProjectError(ex);
-              ProjectData.ClearProjectError();
             }
         }
   }
@@ -202,7 +189,7 @@ public class DataGridCustom : DataGrid
         int i;
         for (i = 0; i <= alSelected.Count - 1; i++)
         {
-            UnSelect(Conversions.ToInteger(alSelected[i]));
+            UnSelect((int)alSelected[i]);
         }
         alSelected.Clear();
         if (SelectedRowsChanged != null)
@@ -214,12 +201,12 @@ public class DataGridCustom : DataGrid
   public void SelectRow(DataGridCell dgc)
   {
       int i;
-      ArrayList alSelectedLast = new ArrayList((ICollection)alSelected);
+      ArrayList alSelectedLast = new ArrayList(alSelected);
 
     // Revert back highlighted rows.
         for (i = 0; i <= alSelected.Count - 1; i++)
 		{
-            UnSelect(Conversions.ToInteger(alSelected[i]));
+            UnSelect((int)alSelected[i]);
 		}
 
         // SHIFT key is pressed?
@@ -227,7 +214,7 @@ public class DataGridCustom : DataGrid
         {
             if (alSelected.Count > 0)
             {
-                int iStart = Conversions.ToInteger(alSelected[0]);
+                int iStart = (int)alSelected[0];
                 int iEnd = dgc.RowNumber;
                 alSelected.Clear();
 
@@ -268,7 +255,7 @@ public class DataGridCustom : DataGrid
         }
         for (i = 0; i <= alSelected.Count - 1; i++)
         {
-            Select(Conversions.ToInteger(alSelected[i]));
+            Select((int)alSelected[i]);
         }
         if (SelectedRowsChanged != null)
         {
@@ -281,9 +268,9 @@ public class DataGridCustom : DataGrid
 		int i;
 		for (i = 0; i <= alSelected.Count - 1; i++)
 		{
-			if (Conversions.ToInteger(alSelected[i]) < this.BindingContext[DataSource, DataMember].Count)
+			if ((int)alSelected[i] < this.BindingContext[DataSource, DataMember].Count)
 			{
-				Select(Conversions.ToInteger(alSelected[i]));
+				Select((int)alSelected[i]);
 			}
 			else
 			{
@@ -323,7 +310,7 @@ public class DataGridCustom : DataGrid
 
       for (iLoop = 0; iLoop <= alSelected.Count - 1; iLoop++)
 			{
-                alSelectedRows.Add(((DataView)DataSource)[Conversions.ToInteger(alSelected[iLoop])].Row);
+                alSelectedRows.Add(((DataView)DataSource)[(int)alSelected[iLoop]].Row);
 			}
 
       var tableColumnNames = new ArrayList();
@@ -333,7 +320,7 @@ public class DataGridCustom : DataGrid
 			}
 			
       // Check if selected header has been sorted
-      sort = "[" + Conversions.ToString(tableColumnNames[hti.Column]) + "]";
+      sort = "[" + (string)tableColumnNames[hti.Column] + "]";
       if (((DataView)DataSource).Sort.IndexOf(sort + ",") == 0)
       {
 				sort += " DESC";
@@ -419,8 +406,7 @@ public class DataGridCustom : DataGrid
 
 	protected override bool IsInputKey(Keys keydata)
 	{
-        bool IsInputKey = true;
-		return IsInputKey;
+		return true;
 	}
 
 	protected override void OnKeyDown(KeyEventArgs ke)
@@ -459,15 +445,13 @@ public class DataGridCustom : DataGrid
             }
             for (i = 0; i <= iCount - 1; i++)
             {
-                var tmpVar = TableStyles[0].GridColumnStyles[i];
-                tmpVar.Width = (int)Math.Round(tmpVar.Width + Math.Round((iGridWidth - iTotalWidth) / (double)iCount, 0));
+                TableStyles[0].GridColumnStyles[i].Width += (int)Math.Round((iGridWidth - iTotalWidth) / (double)iCount, 0);
             }
 
       // Readjust last column width in case the total column widths exceed the grid width
       iTotalWidth = GetTotalWidth();
 
-            var tmpVar2 = TableStyles[0].GridColumnStyles[iCount - 1];
-            tmpVar2.Width = tmpVar2.Width + (iGridWidth - iTotalWidth);
+            TableStyles[0].GridColumnStyles[iCount - 1].Width += iGridWidth - iTotalWidth;
         }
         AddColumnWidthChangedHandler(iCount);
         base.OnResize(e);

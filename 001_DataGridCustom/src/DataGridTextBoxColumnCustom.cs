@@ -1,5 +1,3 @@
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
@@ -56,7 +54,7 @@ public class DataGridTextBoxColumnCustom : DataGridTextBoxColumn, Interfaces.IDa
             int iDataCount = dgrid.BindingContext[dgrid.DataSource, dgrid.DataMember].Count;
 
             // Get column Header Width
-            iDGCColWidth = (int)Math.Round(g.MeasureString(DataGridTableStyle.GridColumnStyles[iCol].HeaderText.ToString(), DataGridTableStyle.HeaderFont, 500, sf).Width);
+            iDGCColWidth = (int)Math.Round(g.MeasureString(DataGridTableStyle.GridColumnStyles[iCol].HeaderText, DataGridTableStyle.HeaderFont, 500, sf).Width);
 
             // Get Width for the entire column (all records)
             for (iRow = 0; iRow < iDataCount; iRow++)
@@ -77,35 +75,31 @@ public class DataGridTextBoxColumnCustom : DataGridTextBoxColumn, Interfaces.IDa
 		// Added for Forecolour 25/06/2015
 		protected override void Paint(Graphics g, Rectangle bounds, CurrencyManager source, int rowNum, Brush backBrush, Brush foreBrush, bool alignToRight)
 		{
-			if (!(dg == null))
+			if (dg != null)
 			{
                 // The brush made for this cell, disposed once the cell is drawn
                 Brush brushCell = null;
-                if (!(dgc == null))
+                if (dgc != null)
 				{
 					try {
-                        foreBrush = brushCell = new SolidBrush(dgc.Invoke(rowNum, iCol, dg));
-                    }catch (Exception ex) { 
-                        ProjectData.SetProjectError(ex);
-						ProjectData.ClearProjectError();
+                        foreBrush = brushCell = new SolidBrush(dgc(rowNum, iCol, dg));
+                    }catch (Exception) { 
                     }
 
 					// catch nothing otherwise setting object reference not set
                     base.Paint(g, bounds, source, rowNum, backBrush, foreBrush, alignToRight);
 				}
-				if (!(dgf == null))
+				if (dgf != null)
 				{
 					Font font;
 					try
                     {
-                        font = dgf.Invoke(rowNum, iCol, dg);
+                        font = dgf(rowNum, iCol, dg);
                         g.FillRectangle(backBrush, bounds);
-                        g.DrawString(Conversions.ToString(dg[rowNum, iCol]), font, foreBrush, bounds.X, bounds.Y);
+                        g.DrawString(Convert.ToString(dg[rowNum, iCol]), font, foreBrush, bounds.X, bounds.Y);
                     }
-					catch (Exception ex2)
+					catch (Exception)
 					{
-						ProjectData.SetProjectError(ex2);
-						ProjectData.ClearProjectError();
 					}
 
 				}

@@ -1,4 +1,3 @@
-using Microsoft.VisualBasic;
 using System.Drawing;
 using System.IO;
 using System.Windows.Forms;
