@@ -12,8 +12,7 @@ Public Class CheckVersion
     ''' Milliseconds. It limits GetResponse only. Reading the body is limited by ReadWriteTimeout
     ''' instead.
     ''' </summary>
-    Private Const TIMEOUT As Integer = 10000
-    ' 10 second timeout
+    Private Const TIMEOUT As Integer = 10000 ' 10 second timeout
 
     Public Delegate Sub UpdateDelegate(ByVal strVersion As String, ByVal blnError As Boolean, ByVal blnTimeout As Boolean)
     Private dlgUpdate As UpdateDelegate
@@ -46,30 +45,30 @@ Public Class CheckVersion
         Try
             Dim hwrqWebRequest As HttpWebRequest
 
-            Dim sReceivem As Stream
+            Dim sResponse As Stream
             Dim sreReadStream As StreamReader
 
-            hwrqWebRequest = HttpWebRequest.Create(CStr(RegistryData.GetValue("Version URL", VERSIONURL)))
             ' Create web request
+            hwrqWebRequest = HttpWebRequest.Create(CStr(RegistryData.GetValue("Version URL", VERSIONURL)))
 
             hwrqWebRequest.Timeout = TIMEOUT
+
             ' Send request
-
             hwrsWebResponse = hwrqWebRequest.GetResponse()
+
             ' Get response
+            sResponse = hwrsWebResponse.GetResponseStream()
 
-            sReceivem = hwrsWebResponse.GetResponseStream()
             ' Start reading data 
-
-            sreReadStream = New StreamReader(sReceivem, System.Text.Encoding.UTF8)
+            sreReadStream = New StreamReader(sResponse, System.Text.Encoding.UTF8)
+            ' Get UTF8 encoded response as a string 
             ' The whole untrimmed body is passed on as the version.
             strResult = sreReadStream.ReadToEnd()
-            ' Get UTF8 encoded response as a string 
 
-            sreReadStream.Close()
-            sReceivem.Close()
-            hwrsWebResponse.Close()
             ' Tidy Up
+            sreReadStream.Close()
+            sResponse.Close()
+            hwrsWebResponse.Close()
         Catch Wex As WebException
             ' WebException, find out if timeout occured
             If Wex.Status = WebExceptionStatus.Timeout Then

@@ -13,19 +13,19 @@ Public Class FormAbout
     End Sub
 
     Private Sub FormAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.lSafePass.Text = Application.ProductName & " " & Application.ProductVersion.Substring(0, Application.ProductVersion.LastIndexOf("."))
         ' Program version
+        Me.lSafePass.Text = Application.ProductName & " " & Application.ProductVersion.Substring(0, Application.ProductVersion.LastIndexOf("."))
         Dim bmp As Bitmap = New Bitmap(Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("SafePass.SafePass.bmp"))
         bmp.MakeTransparent(Color.White)
         Me.pbLogo.Image = bmp
         Me.tbInfo.Text = "SafePass stores and encrypts all your passwords using the 256-bit AES encryption algoritm (Rijndael)."
+        ' Make links clickable
         ' Swaps the default link for one spanning the whole label text, with the address as its
         ' link data.
         Me.llSafePass.Links.Remove(llSafePass.Links(0))
         Me.llSafePass.Links.Add(0, Me.llSafePass.Text.Length, "https://www.safepass.example/safepass")
-        ' Make links clickable
-        cv = New CheckVersion(lblLatestVersion, New CheckVersion.UpdateDelegate(AddressOf CheckVersionResponseHandler))
         ' Create CheckVersion Class passing process for callback & callback function to call
+        cv = New CheckVersion(lblLatestVersion, New CheckVersion.UpdateDelegate(AddressOf CheckVersionResponseHandler))
     End Sub
 
     Private cv As CheckVersion
@@ -40,8 +40,8 @@ Public Class FormAbout
         ' Check for new version when window is first activated
         If blnFirstActivated = False Then
             ' cv was created in Load, which runs before the first Activated.
-            cv.Start()
             ' Query web server for new version
+            cv.Start()
             lblLatestVersion.Text = "Receiving..."
         End If
         blnFirstActivated = True

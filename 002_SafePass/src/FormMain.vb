@@ -622,10 +622,10 @@ Public Class FormMain
         Dim uencoding As New System.Text.UnicodeEncoding
         Dim arrKey() As Byte = Nothing
         Dim arrIV() As Byte = Nothing
-        Dim arrKeyHash(15) As Byte
+        Dim arrDataHashComputed(15) As Byte
         Dim arrDataHash(15) As Byte
         Dim arrKeyHashOriginal(63) As Byte ' 512 bits = 64 bytes
-        Dim InStr As FileStream = Nothing
+        Dim fsInput As FileStream = Nothing
         Dim msData As MemoryStream = Nothing
         Dim dataStream As CryptoStream
         Dim r As RijndaelManaged
@@ -640,7 +640,7 @@ Public Class FormMain
 
             ' Unbuffered: under Mono the CryptoStream reads the file at its handle's position, past
             ' what a buffer has taken in.
-            InStr = New FileStream(strFile, FileMode.Open, FileAccess.Read, FileShare.Read, 1)
+            fsInput = New FileStream(strFile, FileMode.Open, FileAccess.Read, FileShare.Read, 1)
 
             msData = New MemoryStream
             r = New RijndaelManaged
@@ -648,13 +648,13 @@ Public Class FormMain
             r.BlockSize = 256
             r.FeedbackSize = 256
             GenerateKeyAndIV(arrKey, arrKey, arrIV)
-            dataStream = New CryptoStream(InStr, r.CreateDecryptor(arrKey, arrIV), CryptoStreamMode.Read)
+            dataStream = New CryptoStream(fsInput, r.CreateDecryptor(arrKey, arrIV), CryptoStreamMode.Read)
 
-            InStr.Read(arrKeyHashOriginal, 0, arrKeyHashOriginal.Length)
+            fsInput.Read(arrKeyHashOriginal, 0, arrKeyHashOriginal.Length)
 
             If EqualHash(arrKeyHashOriginal, GetKeyHash(arrKey)) Then
-                InStr.Read(arrDataHash, 0, arrDataHash.Length)
-                InStr.Flush()
+                fsInput.Read(arrDataHash, 0, arrDataHash.Length)
+                fsInput.Flush()
 
                 Dim b As Integer = dataStream.ReadByte
                 Do While b <> -1
@@ -667,10 +667,10 @@ Public Class FormMain
                 Dim crypt As New System.Security.Cryptography.MD5CryptoServiceProvider()
 
                 ' Compute data hash
-                arrKeyHash = crypt.ComputeHash(msData)
+                arrDataHashComputed = crypt.ComputeHash(msData)
 
                 ' Check data integrity
-                If EqualHash(arrDataHash, arrKeyHash) Then
+                If EqualHash(arrDataHash, arrDataHashComputed) Then
                     dsSafePass.Tables("password").Rows.Clear()
                     dsSafePass.Tables("properties").Rows.Clear()
                     dsSafePass.EnforceConstraints = True
@@ -716,8 +716,8 @@ Public Class FormMain
             sbp1.Text = ""
             Cursor.Current = Cursors.Default
 
-            If Not InStr Is Nothing Then
-                InStr.Close()
+            If Not fsInput Is Nothing Then
+                fsInput.Close()
             End If
             If Not msData Is Nothing Then
                 msData.Close()
@@ -971,22 +971,22 @@ Public Class FormMain
         If sfdExport.ShowDialog = DialogResult.OK Then
             Dim intRows As Integer = 0
             Dim fs As FileStream
-            Dim reader As StreamWriter
+            Dim writer As StreamWriter
 
             Try
                 fs = New FileStream(sfdExport.FileName, FileMode.Create)
                 ' The file is closed on a write error too; a second error as it closes is caught below.
                 Using fs
-                    reader = New StreamWriter(fs, System.Text.Encoding.Default)
+                    writer = New StreamWriter(fs, System.Text.Encoding.Default)
 
                     For Each dr As DataRow In dsSafePass.Tables("password").Select("", "Title")
-                        reader.WriteLine(dr.Item(0) & vbTab & dr.Item(1) & vbTab & dr.Item(2) & vbTab & dr.Item(3))
+                        writer.WriteLine(dr.Item(0) & vbTab & dr.Item(1) & vbTab & dr.Item(2) & vbTab & dr.Item(3))
                         intRows += 1
                     Next
 
-                    reader.Flush()
+                    writer.Flush()
 
-                    reader.Close()
+                    writer.Close()
                     fs.Close()
                 End Using
 
@@ -1216,12 +1216,12 @@ Public Class FormMain
                         System.Diagnostics.Process.Start(strURL)
                     End If
                 Else
-                    Dim process As New System.Diagnostics.ProcessStartInfo With {
+                    Dim psi As New System.Diagnostics.ProcessStartInfo With {
                         .FileName = "iexplore.exe",
                         .Arguments = QuoteArgument(strURL),
                         .UseShellExecute = True
                     }
-                    System.Diagnostics.Process.Start(process)
+                    System.Diagnostics.Process.Start(psi)
                 End If
             End If
         Catch ex As Exception

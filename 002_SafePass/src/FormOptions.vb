@@ -1,4 +1,3 @@
-Imports BBStuff.Stuff
 Imports System.Windows.Forms
 Imports System.IO
 Public Class FormOptions

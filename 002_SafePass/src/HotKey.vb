@@ -95,9 +95,9 @@ Public Class HotKey
 	Private Function GetApiModifier(ByVal iMod As Integer) As Integer
 		GetApiModifier = 0
 		iMod >>= 16
-		If (iMod And 1) Then GetApiModifier = GetApiModifier Or 4  ' Alt
-		If (iMod And 2) Then GetApiModifier = GetApiModifier Or 2  ' CTRL
-		If (iMod And 4) Then GetApiModifier = GetApiModifier Or 1  ' SHIFT
+		If (iMod And 1) Then GetApiModifier = GetApiModifier Or HotkeyModifierFlags.MOD_SHIFT  ' SHIFT
+		If (iMod And 2) Then GetApiModifier = GetApiModifier Or HotkeyModifierFlags.MOD_CONTROL  ' CTRL
+		If (iMod And 4) Then GetApiModifier = GetApiModifier Or HotkeyModifierFlags.MOD_ALT  ' Alt
 	End Function
 
 	' Unregister hot key
